@@ -1,0 +1,107 @@
+using System;
+using System.Linq;
+using System.Data;
+
+using Integracion;
+using HGInetUBL;
+using HGInetMiFacturaElectonicaController;
+
+namespace IntegracionBelroRel
+{
+    class Program
+    {
+        static void Main(string[] args)
+        {            
+            string Consulta = String.Empty;
+            string Ejecutar = String.Empty;
+            
+
+            string[] sMetodos = String.Concat(args).Split(';');
+            for (int iii = 0; iii < sMetodos.Length; iii++)
+            {
+                if (sMetodos[iii].ToUpper().Contains("DATABASE"))
+                {
+                    Consulta = sMetodos[0].ToString().Replace("|", ",");
+                    Ejecutar = sMetodos[iii].Substring(9);
+                    break;
+                }
+                else
+                    if (sMetodos[iii].ToUpper().Contains("CATALOG"))
+                    {
+                        Consulta = sMetodos[0].ToString().Replace("|", ",");
+                        Ejecutar = sMetodos[iii].Substring(15);
+                        break;
+                    }
+            }
+            
+            Ejecutar = System.Configuration.ConfigurationManager.ConnectionStrings["myConnection"].ConnectionString.Replace("NombreBaseDatos",Ejecutar);
+
+
+            Documentos documento = new Documentos();
+            DataTable tabla = new DataTable();
+            DataTable tablaXColumn = new DataTable();
+            ConexionBD CnnBD = new ConexionBD(Ejecutar);         
+            int iCorrelativo = 0;
+
+            try
+            {
+                if (!String.IsNullOrEmpty(Consulta) || !String.IsNullOrEmpty(Ejecutar))
+                {                    
+                    do
+                    {
+                        iCorrelativo = iCorrelativo + 1;
+                        object[] param = { "TranSQL", 1, "ids", Consulta}; 
+                        tabla = (DataTable)CnnBD.Ejecutar(param, "sp_fe_facturaElectronica");
+                        
+                        if (tabla != null && tabla.Rows.Count > 0)
+                        {
+
+                            try
+                            {
+                                tablaXColumn = tabla.Select("sw in (0,1)").CopyToDataTable();
+                                if (tablaXColumn.Rows.Count > 0)
+                                {
+                                    documento.EnviarFactura(Ejecutar, tablaXColumn);
+                                }
+                                tablaXColumn.Clear();
+                            }
+                            catch (Exception ex1)
+                            {
+                                String error;
+                                error = ex1.Message.ToString();
+                            }
+
+                            try
+                            {
+                                tablaXColumn = tabla.Select("sw = 2").CopyToDataTable();
+                                if (tablaXColumn.Rows.Count > 0)
+                                {
+                                    documento.EnviarNotaCredito(Ejecutar, tablaXColumn);
+                                }
+                            }
+                            catch (Exception)
+                            {
+                            }
+                           
+                        }
+                    } while (tabla != null && tabla.Rows.Count > 0 && Consulta == "0" && iCorrelativo <= 5);                   
+                }
+
+            }
+            catch (Exception ex)
+            {
+            }
+            finally
+            {
+                CnnBD.Close();
+                if (tabla != null)
+                    tabla.Dispose();
+                tablaXColumn.Dispose();
+                System.Windows.Forms.Application.Exit();
+
+            }
+            
+            System.Windows.Forms.Application.Exit();
+        }
+    }
+}
