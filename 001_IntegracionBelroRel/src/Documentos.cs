@@ -19,6 +19,7 @@ using HGInetFeAPI.ModeloServicio;
 using HGInetFeAPI.ModeloServicio.Respuesta;
 using Newtonsoft.Json;
 using Newtonsoft.Json.Linq;
+using Integracion;
 
 
 
@@ -96,7 +97,7 @@ namespace IntegracionBelroRel
                 foreach (DataRow row in dt.Rows)
                 {
                    lcEvento = string.Empty;
-                   
+                   registro = int.Parse(row["CodigoRegistro"].ToString());
                    
                    if (Convert.ToDateTime(row["Fecha"].ToString()).Date >= Convert.ToDateTime("2024/09/30", CultureInfo.InvariantCulture))
                    {
@@ -116,7 +117,6 @@ namespace IntegracionBelroRel
 
                      
                     documento = new Factura();
-                    registro = int.Parse(row["CodigoRegistro"].ToString());
                     lcEvento = "Campo CodigoRegistro " + row["CodigoRegistro"].ToString();
                     documento.CodigoRegistro = row["CodigoRegistro"].ToString();
                     lcEvento = "Campo Documento ";

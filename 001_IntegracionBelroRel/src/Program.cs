@@ -3,8 +3,6 @@ using System.Linq;
 using System.Data;
 
 using Integracion;
-using HGInetUBL;
-using HGInetMiFacturaElectonicaController;
 
 namespace IntegracionBelroRel
 {

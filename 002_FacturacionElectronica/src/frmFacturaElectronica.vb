@@ -128,6 +128,8 @@ Public Class frmFacturaElectronica
     End Sub
 
     Private Sub Personalizar_Enviados()
+        ColorColumnaGrid(DgvEnviado, "DgvEnviColReenvi", ColorFondoLink)
+        ColorColumnaGrid(DgvEnviado, "DgvEnviColDet", ColorFondoLink)
     End Sub
 
     Sub ColorColumnaGrid(ByVal Dgv As DataGridView, ByVal Columna As Object, ByVal Col As Color, Optional ByVal ColSel As Color = Nothing)
