@@ -183,7 +183,7 @@ namespace SqlServerTds
                 }
                 else
                     filas = Math.Max(r.RecordsAffected, 0);
-                w.Done(0x11, filas, 0xC1, tokenDone);
+                w.Done(0x11, filas, (ushort)(r.FieldCount > 0 ? 0xC1 : 0), tokenDone);
             } while (r.NextResult());
             if (tokenDone == 0xFD)
                 w.UltimoDoneFinal();
