@@ -3,7 +3,6 @@
 // convert(type, expr), and db..table / db.dbo.table.
 using System;
 using System.Collections.Generic;
-using System.Text;
 using System.Text.RegularExpressions;
 
 namespace SqlServerTds
@@ -30,7 +29,7 @@ namespace SqlServerTds
             while ((m = Regex.Match(sql, @"\bconvert\s*\(", RegexOptions.IgnoreCase)).Success)
             {
                 int fin = Cierre(sql, m.Index + m.Length);
-                List<string> args = Partes(sql.Substring(m.Index + m.Length, fin - m.Index - m.Length), 0);
+                List<string> args = Partes(sql.Substring(m.Index + m.Length, fin - m.Index - m.Length));
                 sql = sql.Substring(0, m.Index) + "cast(" + args[1].Trim() + " as " + args[0].Trim() + ")" + sql.Substring(fin + 1);
             }
             return sql;
@@ -45,7 +44,7 @@ namespace SqlServerTds
             int hasta = Nivel0(sql, desde, @"\bfrom\b");
             if (hasta < 0) hasta = sql.Length;
 
-            List<string> items = Partes(sql.Substring(desde, hasta - desde), 0);
+            List<string> items = Partes(sql.Substring(desde, hasta - desde));
             for (int i = 0; i < items.Count; i++)
             {
                 Match a = Regex.Match(items[i], @"^(\s*)([\p{L}_][\p{L}\p{N}_]*|\[[^\]]+\])\s*=(?!=)(.*?)(\s*)$", RegexOptions.Singleline);
@@ -68,11 +67,11 @@ namespace SqlServerTds
         }
 
         /// <summary>Splits at the commas outside parentheses and strings.</summary>
-        private static List<string> Partes(string s, int desde)
+        private static List<string> Partes(string s)
         {
             List<string> partes = new List<string>();
-            int nivel = 0, inicio = desde;
-            for (int i = desde; i < s.Length; i = Siguiente(s, i))
+            int nivel = 0, inicio = 0;
+            for (int i = 0; i < s.Length; i = Siguiente(s, i))
             {
                 if (s[i] == '(') nivel++;
                 else if (s[i] == ')') nivel--;
