@@ -43,6 +43,13 @@ Public Class Ventana
         Return Grid.Rows.Cast(Of DataGridViewRow).First(Function(r) CInt(r.Cells("Id").Value) = Id)
     End Function
 
+    ''' <summary>Checks both date pickers with these bounds.</summary>
+    Public Sub Fechas(Desde As Date, Hasta As Date)
+        Dim Inf = Control(Of DateTimePicker)("DtpFechaInf"), Sup = Control(Of DateTimePicker)("DtpFechaSup")
+        Inf.Value = Desde : Inf.Checked = True
+        Sup.Value = Hasta : Sup.Checked = True
+    End Sub
+
     Public Sub Cargar()
         Control(Of Button)("BtnCargar").PerformClick()
     End Sub

@@ -26,13 +26,11 @@ Public Class VentanaTests
         Ventana.Documento(202, 2, 2, "2022-03-20")
         Ventana.Documento(203, 1, 0, "2022-03-12")
         Using V As New Ventana
-            Dim Inf = V.Control(Of DateTimePicker)("DtpFechaInf"), Sup = V.Control(Of DateTimePicker)("DtpFechaSup")
-            Inf.Value = New Date(2022, 3, 9) : Inf.Checked = True
-            Sup.Value = New Date(2022, 3, 15) : Sup.Checked = True
+            V.Fechas(New Date(2022, 3, 9), New Date(2022, 3, 15))
             V.Cargar()
             Assert.Equal({201, 203}, V.Ids().OrderBy(Function(i) i))
 
-            Sup.Value = New Date(2022, 3, 31)
+            V.Control(Of DateTimePicker)("DtpFechaSup").Value = New Date(2022, 3, 31)
             V.Control(Of ComboBox)("CboEstado").SelectedValue = 2
             V.Cargar()
             Assert.Equal({202}, V.Ids())
@@ -108,10 +106,7 @@ Public Class VentanaTests
         Ventana.Documento(222, 2, 6, "2021-07-01")
         Ventana.Documento(223, 2, 6, "2021-07-01")
         Using V As New Ventana
-            V.Control(Of DateTimePicker)("DtpFechaInf").Value = New Date(2021, 7, 1)
-            V.Control(Of DateTimePicker)("DtpFechaInf").Checked = True
-            V.Control(Of DateTimePicker)("DtpFechaSup").Value = New Date(2021, 7, 1)
-            V.Control(Of DateTimePicker)("DtpFechaSup").Checked = True
+            V.Fechas(New Date(2021, 7, 1), New Date(2021, 7, 1))
             V.Cargar()
             V.Control(Of CheckBox)("ChkReeVarios").Checked = True
             Assert.True(V.Control(Of Button)("BtnReenviar").Visible)
