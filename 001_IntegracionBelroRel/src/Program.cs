@@ -27,7 +27,7 @@ namespace IntegracionBelroRel
                     if (sMetodos[iii].ToUpper().Contains("CATALOG"))
                     {
                         Consulta = sMetodos[0].ToString().Replace("|", ",");
-                        Ejecutar = sMetodos[iii].Substring(16);
+                        Ejecutar = sMetodos[iii].Substring(15);
                         break;
                     }
             }
