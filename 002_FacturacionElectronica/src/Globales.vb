@@ -681,6 +681,10 @@ Module Globales
         Catch ex As Exception
             Enviar_Correo = False
             Throw ex
+        Finally
+            ' Disposing the message releases its attachments' files.
+            If Not IsNothing(Correo) Then Correo.Dispose()
+            If Not IsNothing(Smtp) Then Smtp.Dispose()
         End Try
 
     End Function
@@ -745,6 +749,7 @@ Module Globales
                 Enviar_Correo_documento = False
             End If
         End If
+        con.Close()
 
         Try
             My.Computer.FileSystem.DeleteFile(Path_APP & "reportesPDF\factura.pdf")
@@ -924,7 +929,10 @@ Module Globales
 
         Try
             BinarioImagen = New MemoryStream(Contenido)
-            Imagen = System.Drawing.Image.FromStream(BinarioImagen)
+            ' The copy no longer needs the stream, which an image read from it does.
+            Using Original As System.Drawing.Image = System.Drawing.Image.FromStream(BinarioImagen)
+                Imagen = New Bitmap(Original)
+            End Using
             BinarioImagen.Close()
 
             Devolver_Imagen_Byte_Por_Byte = Imagen

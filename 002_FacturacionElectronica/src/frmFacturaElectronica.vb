@@ -62,6 +62,8 @@ Public Class frmFacturaElectronica
 
         Catch ex As Exception
 
+        Finally
+            NoReloj()
         End Try
     End Sub
 
@@ -203,7 +205,8 @@ Public Class frmFacturaElectronica
                 Hacer_Busqueda(MySql, Nothing, "", True)
             End If
         Catch ex As Exception
-
+            NoReloj()
+            E_Mensaje(ex.Message)
         Finally
             Desconectar(cnx)
         End Try
@@ -255,13 +258,14 @@ Public Class frmFacturaElectronica
                 End If
             Next
 
-            ' This runs whenever a selected row has not yet been sent by a batch. It does not
-            ' check ChkPendiente.
-            If envio Then Shell(Path_APP & "ElectronicoXML.EXE " & "-1" & ";DATABASE=" & MyBaseDatos, AppWinStyle.MinimizedFocus, True, -1)
+            ' This runs whenever a selected row has not yet been sent by a batch, unless Pendiente
+            ' only marks them.
+            If envio And Not ChkPendiente.Checked Then Shell(Path_APP & "ElectronicoXML.EXE " & "-1" & ";DATABASE=" & MyBaseDatos, AppWinStyle.MinimizedFocus, True, -1)
 
             NoReloj()
             Mensaje("Proceso terminado")
         Catch ex As Exception
+            NoReloj()
             E_Mensaje(ex.Message.ToString)
         End Try
     End Sub

@@ -97,6 +97,18 @@ Public Class VentanaTests
             V.Respuesta = DialogResult.No
             V.Clic("DgvEnviColReenvi", V.Fila(211))
             Assert.Equal(0, Ventana.EstadoEnBase(211))
+
+            ' Without the generator the window says so and takes the wait cursor off.
+            Dim Generador As String = "C:\weltatro_files\bin14\ElectronicoXML.EXE"
+            IO.File.Move(Generador, Generador & ".aparte")
+            Try
+                V.Respuesta = DialogResult.Yes
+                V.Clic("DgvEnviColReenvi", V.Fila(211))
+            Finally
+                IO.File.Move(Generador & ".aparte", Generador)
+            End Try
+            Assert.StartsWith("Se presentó el siguiente error: ", V.Mensajes.Last)
+            Assert.Equal(Cursors.Default, Cursor.Current)
         End Using
     End Sub
 
@@ -118,8 +130,14 @@ Public Class VentanaTests
             V.Clic("DgvEnvColSel", V.Fila(223))
             Assert.False(CBool(V.Fila(223).Cells("DgvEnvColSel").Value))
 
+            ' Pendiente only marks them; the generator doesn't run.
+            V.Control(Of CheckBox)("ChkPendiente").Checked = True
             V.Control(Of Button)("BtnReenviar").PerformClick()
-            Assert.Equal({"¿Seguro de reenviar los documentos seleccionados?", "Proceso terminado"}, V.Mensajes)
+            Assert.Equal({-1, -1, 6}, {Ventana.EstadoEnBase(221), Ventana.EstadoEnBase(222), Ventana.EstadoEnBase(223)})
+
+            V.Control(Of CheckBox)("ChkPendiente").Checked = False
+            V.Control(Of Button)("BtnReenviar").PerformClick()
+            Assert.Equal({"¿Seguro de reenviar los documentos seleccionados?", "Proceso terminado"}, V.Mensajes.Skip(2))
             Assert.Equal({1, 1, 6}, {Ventana.EstadoEnBase(221), Ventana.EstadoEnBase(222), Ventana.EstadoEnBase(223)})
         End Using
     End Sub
