@@ -59,13 +59,14 @@ namespace IntegracionBelroRel
                         
                         object[] param = new object[]{"id", doc.CodigoRegistro,"id_estado",doc.IdEstado,
                                                      "id_proceso", doc.IdProceso,"fecha",Convert.ToDateTime(doc.FechaRecepcion),
-                                                     "notas", doc.Error.Mensaje,"cufe", doc.Cufe};
+                                                     "notas", doc.Error == null ? "" : doc.Error.Mensaje,"cufe", doc.Cufe};
                         conexBD.Ejecutar(param, "sp_fe_factura_confirmacion");
 
                     }
                 }
                 catch (Exception)
                 {
+                    throw;
                 }
 
                 finally
@@ -349,6 +350,7 @@ namespace IntegracionBelroRel
                     MemoryStream ms = new MemoryStream();
                     Bitmap btm = new Bitmap(imagepath);
                     btm.Save(ms, System.Drawing.Imaging.ImageFormat.Png);
+                    btm.Dispose();
                     byte[] imgBytes = new byte[ms.Length - 1];
                     imgBytes = ms.ToArray();
                     string logotipo = Convert.ToBase64String(imgBytes);
@@ -397,7 +399,7 @@ namespace IntegracionBelroRel
             }
             catch(Exception ex)
             {
-               
+               conexBD.Close();
                conexBD = new ConexionBD(ConfigurationManager.ConnectionStrings["FacElectronica"].ConnectionString);
                object[] param = new object[]{"id",registro,"id_estado",6,
                                                      "fecha",DateTime.Now,
@@ -441,7 +443,7 @@ namespace IntegracionBelroRel
                     {
                         object[] param = new object[]{"id", doc.CodigoRegistro,"id_estado",doc.IdEstado,
                                                      "id_proceso", doc.IdProceso,"fecha",Convert.ToDateTime(doc.FechaRecepcion),
-                                                     "notas", doc.Error.Mensaje,"cufe", doc.Cufe};
+                                                     "notas", doc.Error == null ? "" : doc.Error.Mensaje,"cufe", doc.Cufe};
                         
                          
 
@@ -451,6 +453,7 @@ namespace IntegracionBelroRel
                 }
                 catch (Exception)
                 {
+                    throw;
                 }
 
                 finally
@@ -713,6 +716,7 @@ namespace IntegracionBelroRel
                     MemoryStream ms = new MemoryStream();
                     Bitmap btm = new Bitmap(imagepath);
                     btm.Save(ms, System.Drawing.Imaging.ImageFormat.Png);
+                    btm.Dispose();
                     byte[] imgBytes = new byte[ms.Length - 1];
                     imgBytes = ms.ToArray();
                     string logotipo = Convert.ToBase64String(imgBytes);
@@ -760,7 +764,7 @@ namespace IntegracionBelroRel
             }
             catch (Exception ex)
             {
-
+                conexBD.Close();
                 conexBD = new ConexionBD(ConfigurationManager.ConnectionStrings["FacElectronica"].ConnectionString);
                 object[] param = new object[]{"id",registro,"id_estado",6,
                                                      "fecha",DateTime.Now,

@@ -43,7 +43,7 @@ namespace IntegracionBelroRel
 
             try
             {
-                if (!String.IsNullOrEmpty(Consulta) || !String.IsNullOrEmpty(Ejecutar))
+                if (!String.IsNullOrEmpty(Consulta) && !String.IsNullOrEmpty(Ejecutar))
                 {                    
                     do
                     {
@@ -67,6 +67,12 @@ namespace IntegracionBelroRel
                             {
                                 String error;
                                 error = ex1.Message.ToString();
+                                // A batch without invoices also ends here, from CopyToDataTable.
+                                if (tabla.Select("sw in (0,1)").Length > 0)
+                                {
+                                    Console.Error.WriteLine(error);
+                                    Environment.ExitCode = 1;
+                                }
                             }
 
                             try
@@ -77,8 +83,13 @@ namespace IntegracionBelroRel
                                     documento.EnviarNotaCredito(Ejecutar, tablaXColumn);
                                 }
                             }
-                            catch (Exception)
+                            catch (Exception ex2)
                             {
+                                if (tabla.Select("sw = 2").Length > 0)
+                                {
+                                    Console.Error.WriteLine(ex2.Message);
+                                    Environment.ExitCode = 1;
+                                }
                             }
                            
                         }
@@ -88,6 +99,8 @@ namespace IntegracionBelroRel
             }
             catch (Exception ex)
             {
+                Console.Error.WriteLine(ex.Message);
+                Environment.ExitCode = 1;
             }
             finally
             {
