@@ -4,14 +4,14 @@
 set -euo pipefail
 cd "$(dirname "$0")"
 for proyecto in stubs/SqlServerTds/SqlServerTds.csproj \
-    001_IntegracionBelroRel/tests/IntegracionBelroRel.Tests.csproj \
-    002_FacturacionElectronica/tests/FacturacionElectronica.Tests.vbproj; do
+    IntegracionBelroRel/tests/IntegracionBelroRel.Tests.csproj \
+    FacturacionElectronica/tests/FacturacionElectronica.Tests.vbproj; do
   dotnet build -c Release "$proyecto"
 done
 bash db/iniciar.sh db/ejemplo.sql tests/datos.sql
 ./ventana.sh --preparar
-export MONO_PATH="$PWD/001_IntegracionBelroRel/src/bin/Release/net48"
+export MONO_PATH="$PWD/IntegracionBelroRel/src/bin/Release/net48"
 paquetes=$(dotnet nuget locals global-packages --list | sed 's/^global-packages: //')
 xvfb-run -a mono "$paquetes/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe" \
-  002_FacturacionElectronica/tests/bin/Release/net48/FacturacionElectronica.Tests.dll \
-  001_IntegracionBelroRel/tests/bin/Release/net48/IntegracionBelroRel.Tests.dll -parallel none
+  FacturacionElectronica/tests/bin/Release/net48/FacturacionElectronica.Tests.dll \
+  IntegracionBelroRel/tests/bin/Release/net48/IntegracionBelroRel.Tests.dll -parallel none

@@ -5,7 +5,7 @@
 # its .config beside it, and MONO_PATH for the generator's libraries.
 set -euo pipefail
 cd "$(dirname "$0")"
-generador="$PWD/001_IntegracionBelroRel/src/bin/Release/net48/ElectronicoXML.exe"
+generador="$PWD/IntegracionBelroRel/src/bin/Release/net48/ElectronicoXML.exe"
 chmod +x "$generador"
 export MONO_PATH="${generador%/*}"
 mkdir -p C:/weltatro_files/bin14
@@ -14,4 +14,4 @@ for nombre in C:/weltatro_files/bin14/ElectronicoXML.EXE 'C:\weltatro_files\bin1
   ln -sf "$generador.config" "$nombre.config"
 done
 [ "${1:-}" = "--preparar" ] && exit 0
-exec mono 002_FacturacionElectronica/src/bin/Release/net48/FacturacionElectronica.exe
+exec mono FacturacionElectronica/src/bin/Release/net48/FacturacionElectronica.exe

@@ -42,7 +42,7 @@ namespace IntegracionBelroRel.Tests
 
         private static void Generador(string argumento)
         {
-            string exe = Path.Combine(Raiz, "001_IntegracionBelroRel/src/bin/Release/net48/ElectronicoXML.exe");
+            string exe = Path.Combine(Raiz, "IntegracionBelroRel/src/bin/Release/net48/ElectronicoXML.exe");
             using (Process p = Process.Start(new ProcessStartInfo("mono", "\"" + exe + "\" " + argumento) { WorkingDirectory = Raiz, UseShellExecute = false }))
                 Assert.True(p.WaitForExit(120000), "the generator did not end");
         }
