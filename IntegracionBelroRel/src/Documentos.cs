@@ -39,8 +39,6 @@ namespace IntegracionBelroRel
 
         public void EnviarFactura(string BasedeDatos, DataTable dt)
         {
-            
-            string lcEvento = string.Empty;
 
             List<DocumentoRespuesta> resultadoLista = new List<DocumentoRespuesta>();
             List<Factura> listado = ConstruirFactura(BasedeDatos, dt);
@@ -64,18 +62,10 @@ namespace IntegracionBelroRel
 
                     }
                 }
-                catch (Exception)
-                {
-                    throw;
-                }
-
                 finally
                 {
                     conexBD.Close();
                 }
-            }
-            else
-            {
             }
 
         }
@@ -282,13 +272,13 @@ namespace IntegracionBelroRel
                         object[] param = new object[]{"TranSQL", 2,
                                                      "ids", int.Parse(row["id"].ToString()) 
                                                      };
-                        items = (DataTable)conexBD.Ejecutar(param, "sp_fe_facturaElectronica");
+                        items = conexBD.Ejecutar(param, "sp_fe_facturaElectronica");
 
                     
                         foreach (DataRow i in items.Rows)
                         {
                             detalle = new DocumentoDetalle();
-                            lcEvento = "Campo " + int.Parse(i["Codigo"].ToString()).ToString();
+                            lcEvento = "Campo " + int.Parse(i["Codigo"].ToString());
                             detalle.Codigo = int.Parse(i["Codigo"].ToString());
                             lcEvento = "Campo " + detalle.Codigo.ToString() + " ProductoCodigo";
                             detalle.ProductoCodigo = i["ProductoCodigo"].ToString();
@@ -351,8 +341,7 @@ namespace IntegracionBelroRel
                     Bitmap btm = new Bitmap(imagepath);
                     btm.Save(ms, System.Drawing.Imaging.ImageFormat.Png);
                     btm.Dispose();
-                    byte[] imgBytes = new byte[ms.Length - 1];
-                    imgBytes = ms.ToArray();
+                    byte[] imgBytes = ms.ToArray();
                     string logotipo = Convert.ToBase64String(imgBytes);
 
                     lcEvento = "Campo Campo1";
@@ -363,16 +352,16 @@ namespace IntegracionBelroRel
                     campoFormato = new FormatoCampo();
 
                     lcEvento = "Campo Campo2";
-                    campoFormato.Descripcion = row["Campo2"].ToString().Substring(0, row["Campo2"].ToString().IndexOf("|")).ToString();
-                    campoFormato.Valor =  row["Campo2"].ToString().Substring(row["Campo2"].ToString().IndexOf("|") + 1).ToString();
+                    campoFormato.Descripcion = row["Campo2"].ToString().Substring(0, row["Campo2"].ToString().IndexOf("|"));
+                    campoFormato.Valor =  row["Campo2"].ToString().Substring(row["Campo2"].ToString().IndexOf("|") + 1);
                     campoFormato.Ubicacion = "Campo2";
                     listadoCampoFormato.Add(campoFormato);
                     campoFormato = new FormatoCampo();
 
  
                     lcEvento = "Campo Campo3";
-                    campoFormato.Descripcion = row["Campo3"].ToString().Substring(0, row["Campo3"].ToString().IndexOf("|")).ToString();
-                    campoFormato.Valor = row["Campo3"].ToString().Substring(row["Campo3"].ToString().IndexOf("|") + 1).ToString();
+                    campoFormato.Descripcion = row["Campo3"].ToString().Substring(0, row["Campo3"].ToString().IndexOf("|"));
+                    campoFormato.Valor = row["Campo3"].ToString().Substring(row["Campo3"].ToString().IndexOf("|") + 1);
                     campoFormato.Ubicacion = "Campo3";
                     listadoCampoFormato.Add(campoFormato);
                     campoFormato = new FormatoCampo();
@@ -403,7 +392,7 @@ namespace IntegracionBelroRel
                conexBD = new ConexionBD(ConfigurationManager.ConnectionStrings["FacElectronica"].ConnectionString);
                object[] param = new object[]{"id",registro,"id_estado",6,
                                                      "fecha",DateTime.Now,
-                                                     "notas", lcEvento + " " + ex.Message.ToString()};
+                                                     "notas", lcEvento + " " + ex.Message};
                         conexBD.Ejecutar(param, "sp_fe_factura_confirmacion");
 
                 return listado;             
@@ -451,18 +440,10 @@ namespace IntegracionBelroRel
 
                     }
                 }
-                catch (Exception)
-                {
-                    throw;
-                }
-
                 finally
                 {
                     conexBD.Close();
                 }
-            }
-            else
-            {
             }
 
         }
@@ -651,13 +632,13 @@ namespace IntegracionBelroRel
                     object[] param = new object[]{"TranSQL", 2,
                                                      "ids", int.Parse(row["id"].ToString()) 
                                                      };
-                    items = (DataTable)conexBD.Ejecutar(param, "sp_fe_facturaElectronica");
+                    items = conexBD.Ejecutar(param, "sp_fe_facturaElectronica");
 
 
                     foreach (DataRow i in items.Rows)
                     {
                         detalle = new DocumentoDetalle();
-                        lcEvento = "Campo " + int.Parse(i["Codigo"].ToString()).ToString();
+                        lcEvento = "Campo " + int.Parse(i["Codigo"].ToString());
                         detalle.Codigo = int.Parse(i["Codigo"].ToString());
                         lcEvento = "Campo " + detalle.Codigo.ToString() + "ProductoCodigo";
                         detalle.ProductoCodigo = i["ProductoCodigo"].ToString();
@@ -717,8 +698,7 @@ namespace IntegracionBelroRel
                     Bitmap btm = new Bitmap(imagepath);
                     btm.Save(ms, System.Drawing.Imaging.ImageFormat.Png);
                     btm.Dispose();
-                    byte[] imgBytes = new byte[ms.Length - 1];
-                    imgBytes = ms.ToArray();
+                    byte[] imgBytes = ms.ToArray();
                     string logotipo = Convert.ToBase64String(imgBytes);
 
                     lcEvento = "Campo Campo1";
@@ -729,16 +709,16 @@ namespace IntegracionBelroRel
                     campoFormato = new FormatoCampo();
 
                     lcEvento = "Campo Campo2";
-                    campoFormato.Descripcion = row["Campo2"].ToString().Substring(0, row["Campo2"].ToString().IndexOf("|")).ToString();
-                    campoFormato.Valor = row["Campo2"].ToString().Substring(row["Campo2"].ToString().IndexOf("|") + 1).ToString();
+                    campoFormato.Descripcion = row["Campo2"].ToString().Substring(0, row["Campo2"].ToString().IndexOf("|"));
+                    campoFormato.Valor = row["Campo2"].ToString().Substring(row["Campo2"].ToString().IndexOf("|") + 1);
                     campoFormato.Ubicacion = "Campo2";
                     listadoCampoFormato.Add(campoFormato);
                     campoFormato = new FormatoCampo();
 
 
                     lcEvento = "Campo Campo3";
-                    campoFormato.Descripcion = row["Campo3"].ToString().Substring(0, row["Campo3"].ToString().IndexOf("|")).ToString();
-                    campoFormato.Valor = row["Campo3"].ToString().Substring(row["Campo3"].ToString().IndexOf("|") + 1).ToString();
+                    campoFormato.Descripcion = row["Campo3"].ToString().Substring(0, row["Campo3"].ToString().IndexOf("|"));
+                    campoFormato.Valor = row["Campo3"].ToString().Substring(row["Campo3"].ToString().IndexOf("|") + 1);
                     campoFormato.Ubicacion = "Campo3";
                     listadoCampoFormato.Add(campoFormato);
                     campoFormato = new FormatoCampo();
@@ -768,7 +748,7 @@ namespace IntegracionBelroRel
                 conexBD = new ConexionBD(ConfigurationManager.ConnectionStrings["FacElectronica"].ConnectionString);
                 object[] param = new object[]{"id",registro,"id_estado",6,
                                                      "fecha",DateTime.Now,
-                                                     "notas", lcEvento + " " + ex.Message.ToString()};
+                                                     "notas", lcEvento + " " + ex.Message};
                 conexBD.Ejecutar(param, "sp_fe_factura_confirmacion");
 
                 return listado;

@@ -11,7 +11,7 @@ namespace IntegracionBelroRel
         static void Main(string[] args)
         {            
             string Consulta = String.Empty;
-            string Ejecutar = String.Empty;
+            string BasedeDatos = String.Empty;
             
 
             string[] sMetodos = String.Concat(args).Split(';');
@@ -19,37 +19,37 @@ namespace IntegracionBelroRel
             {
                 if (sMetodos[iii].ToUpper().Contains("DATABASE"))
                 {
-                    Consulta = sMetodos[0].ToString().Replace("|", ",");
-                    Ejecutar = sMetodos[iii].Substring(9);
+                    Consulta = sMetodos[0].Replace("|", ",");
+                    BasedeDatos = sMetodos[iii].Substring(9);
                     break;
                 }
                 else
                     if (sMetodos[iii].ToUpper().Contains("CATALOG"))
                     {
-                        Consulta = sMetodos[0].ToString().Replace("|", ",");
-                        Ejecutar = sMetodos[iii].Substring(15);
+                        Consulta = sMetodos[0].Replace("|", ",");
+                        BasedeDatos = sMetodos[iii].Substring(15);
                         break;
                     }
             }
             
-            Ejecutar = System.Configuration.ConfigurationManager.ConnectionStrings["myConnection"].ConnectionString.Replace("NombreBaseDatos",Ejecutar);
+            BasedeDatos = System.Configuration.ConfigurationManager.ConnectionStrings["myConnection"].ConnectionString.Replace("NombreBaseDatos",BasedeDatos);
 
 
             Documentos documento = new Documentos();
             DataTable tabla = new DataTable();
             DataTable tablaXColumn = new DataTable();
-            ConexionBD CnnBD = new ConexionBD(Ejecutar);         
+            ConexionBD CnnBD = new ConexionBD(BasedeDatos);         
             int iCorrelativo = 0;
 
             try
             {
-                if (!String.IsNullOrEmpty(Consulta) && !String.IsNullOrEmpty(Ejecutar))
+                if (!String.IsNullOrEmpty(Consulta) && !String.IsNullOrEmpty(BasedeDatos))
                 {                    
                     do
                     {
                         iCorrelativo = iCorrelativo + 1;
                         object[] param = { "TranSQL", 1, "ids", Consulta}; 
-                        tabla = (DataTable)CnnBD.Ejecutar(param, "sp_fe_facturaElectronica");
+                        tabla = CnnBD.Ejecutar(param, "sp_fe_facturaElectronica");
                         
                         if (tabla != null && tabla.Rows.Count > 0)
                         {
@@ -59,18 +59,16 @@ namespace IntegracionBelroRel
                                 tablaXColumn = tabla.Select("sw in (0,1)").CopyToDataTable();
                                 if (tablaXColumn.Rows.Count > 0)
                                 {
-                                    documento.EnviarFactura(Ejecutar, tablaXColumn);
+                                    documento.EnviarFactura(BasedeDatos, tablaXColumn);
                                 }
                                 tablaXColumn.Clear();
                             }
                             catch (Exception ex1)
                             {
-                                String error;
-                                error = ex1.Message.ToString();
                                 // A batch without invoices also ends here, from CopyToDataTable.
                                 if (tabla.Select("sw in (0,1)").Length > 0)
                                 {
-                                    Console.Error.WriteLine(error);
+                                    Console.Error.WriteLine(ex1.Message);
                                     Environment.ExitCode = 1;
                                 }
                             }
@@ -80,7 +78,7 @@ namespace IntegracionBelroRel
                                 tablaXColumn = tabla.Select("sw = 2").CopyToDataTable();
                                 if (tablaXColumn.Rows.Count > 0)
                                 {
-                                    documento.EnviarNotaCredito(Ejecutar, tablaXColumn);
+                                    documento.EnviarNotaCredito(BasedeDatos, tablaXColumn);
                                 }
                             }
                             catch (Exception ex2)
