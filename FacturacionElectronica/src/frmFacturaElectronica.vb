@@ -266,7 +266,7 @@ Public Class frmFacturaElectronica
             Mensaje("Proceso terminado")
         Catch ex As Exception
             NoReloj()
-            E_Mensaje(ex.Message.ToString)
+            E_Mensaje(ex.Message)
         End Try
     End Sub
 
